@@ -8,7 +8,7 @@ Imports System.Text.RegularExpressions
 Imports System.Drawing
 Imports System.Data
 
-Partial Class RadiologyAjaxRequest
+Partial Public Class RadiologyAjaxRequest
     Inherits System.Web.UI.Page
 
 #Region "Page Load"
@@ -19,6 +19,26 @@ Partial Class RadiologyAjaxRequest
             Select Case Request("ReqType")
                 Case "SetBillCounterAndOutLet"
                     SetBillCounterAndOutLet(Request("BillCounter"))
+                Case "GetDialiserType"
+                    GetDialiserType(Request("SearchVal"))
+                Case "GetMachine"
+                    GetMachine(Request("SearchVal"))
+                Case "GetAllDialysateType"
+                    GetAllDialysateType(Request("SearchVal"))
+                Case "GetAntiCoagulants"
+                    GetAntiCoagulants(Request("SearchVal"))
+                Case "GetAntiCoagTypes"
+                    GetAntiCoagTypes(Request("AntiCoag"), Request("SearchStr"))
+                Case "GetDialysisFrequency"
+                    GetDialysisFrequency(Request("SearchVal"))
+                Case "GetAllDialysissessions"
+                    GetAllDialysissessions(Request("SearchVal"), Request("Controlid"))
+                Case "Dial_GetAllCheckList"
+                    Dial_GetAllCheckList()
+                Case "Dial_GetAllDialysisPAtients"
+                    Dial_GetAllDialysisPAtients(Request("DoCode"), Request("FromDate"), Request("ToDate"))
+                Case "GetAllMedicines"
+                    GetAllMedicines(Request("Pt_No"), Request("Do_Code"), Request("mode"), Request("filter"))
             End Select
         Catch ex As Exception
             Dim GenFx As New GenFunction
@@ -548,6 +568,7 @@ Partial Class RadiologyAjaxRequest
         Try
             filter = filter.ToUpper()
             If mode = "GENERIC" Then
+                dt = MedicineBll.GetBilledMedicine(Pt_No, Do_Code, "", "", filter, True)
             Else
                 dt = MedicineBll.GetBilledMedicine(Pt_No, Do_Code, "", "", filter, False)
             End If

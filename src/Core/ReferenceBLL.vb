@@ -1,0 +1,4 @@
+Namespace Cylaza.Sysatro.CAS.Core
+    Public Class ReferenceBLL
+    End Class
+End Namespace
