@@ -6,7 +6,6 @@ cd "$(dirname "$0")"
 site=$(readlink -f "${SITE:-src}")
 [ -f "$site/App_Data/CAS.db" ] || sqlite3 "$site/App_Data/CAS.db" < src/App_Data/schema.sql
 run=$(mktemp -d)
-export MONO_IOMAP=all
 fastcgi-mono-server4 /applications=/:"$site" /socket=tcp:127.0.0.1:9000 &
 fcgi=$!
 nginx -p "$run" -c "$PWD/host/nginx.conf" &
