@@ -53,7 +53,7 @@ Partial Public Class RadiologyAjaxRequest
         Try
             Dim DialysisBll As New DialysisBLL
             Dim builder As New StringBuilder
-            Dim dt As DataTable = DialysisBll.GetDialysateType(SearchVal)
+            Dim dt As DataTable = DialysisBll.GetDialyserType(SearchVal)
             If Not dt Is Nothing AndAlso dt.Rows.Count > 0 Then
                 builder.AppendLine("<Ul>")
                 For Each dr As DataRow In dt.Rows

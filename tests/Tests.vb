@@ -12,7 +12,7 @@ Module Tests
             Dim Body As String = Client.DownloadString(Url("SetBillCounterAndOutLet&BillCounter=BC1"))
             Check("SetBillCounterAndOutLet", Body = "" AndAlso Client.ResponseHeaders("Set-Cookie").Contains("ASP.NET_SessionId=") AndAlso Not File.Exists(LogFile))
         End Using
-        CheckList("GetDialiserType", "GetDialiserType&SearchVal=bicarb", "InsertDialyserType", "bicarb", "Bicarbonate", "DT1", "Bicarbonate Low Calcium", "DT3")
+        CheckList("GetDialiserType lists dialyser types", "GetDialiserType&SearchVal=flux", "InsertDialyserType", "flux", "High flux F8", "DR1", "Low flux F6", "DR2")
         CheckList("GetMachine", "GetMachine&SearchVal=BAY", "InsertDialysisMachine", "BAY", "Machine Bay 1", "MA1", "Machine Bay 2 (ICU)", "MA2")
         CheckList("GetAllDialysateType", "GetAllDialysateType&SearchVal=carb", "InsertDialysateType", "carb", "Bicarbonate", "DT1", "Bicarbonate Low Calcium", "DT3")
         CheckList("GetAntiCoagulants", "GetAntiCoagulants&SearchVal=hep", "InsertAnticoagulants", "hep", "Heparin", "AC1", "Low Molecular Weight Heparin", "AC3")

@@ -1,5 +1,6 @@
 -- Test data for tests/Tests.vb, loaded after src/App_Data/schema.sql.
 INSERT INTO DIALYSATETYPE VALUES ('DT1', 'Bicarbonate'), ('DT2', 'Acetate'), ('DT3', 'Bicarbonate Low Calcium');
+INSERT INTO DIALYSERTYPE VALUES ('DR1', 'High flux F8'), ('DR2', 'Low flux F6'), ('DR3', 'Polysulfone 1.8 m2');
 INSERT INTO DIALYSISMACHINE VALUES ('MA1', 'Machine Bay 1'), ('MA2', 'Machine Bay 2 (ICU)'), ('MA3', 'Portable RO unit');
 INSERT INTO ANTICOAGULANT VALUES ('AC1', 'Heparin'), ('AC2', 'Citrate'), ('AC3', 'Low Molecular Weight Heparin');
 INSERT INTO ANTICOAGTYPE VALUES ('AT1', 'AC1', 'Bolus'), ('AT2', 'AC1', 'Continuous infusion'), ('AT3', 'AC2', 'Continuous regional');

@@ -8,6 +8,10 @@ Namespace Cylaza.Sysatro.CAS.Core
             Return DataAccess.GetDataTable("SELECT DT_CODE, DTC_DESC FROM DIALYSATETYPE WHERE DTC_DESC LIKE '%' || @p0 || '%' ORDER BY DTC_DESC", SearchVal)
         End Function
 
+        Public Function GetDialyserType(ByVal SearchVal As String) As DataTable
+            Return DataAccess.GetDataTable("SELECT DT_CODE, DTC_DESC FROM DIALYSERTYPE WHERE DTC_DESC LIKE '%' || @p0 || '%' ORDER BY DTC_DESC", SearchVal)
+        End Function
+
         Public Function GetMachineCode(ByVal SearchVal As String) As DataTable
             Return DataAccess.GetDataTable("SELECT MA_CODE, MAC_DESC FROM DIALYSISMACHINE WHERE MAC_DESC LIKE '%' || @p0 || '%' ORDER BY MAC_DESC", SearchVal)
         End Function
