@@ -213,6 +213,7 @@ Partial Public Class RadiologyAjaxRequest
             builder.AppendLine("     <div>")
             dtGroups = DialysisBll.GetHemoDialysisGroups
             If dtGroups.Rows.Count > 0 Then
+                builder.AppendLine("<div>")
                 For Each drM As DataRow In dtGroups.Rows
                     builder.AppendLine("<div id='divGroup'> ")
                     builder.AppendLine("<div class='divGropHead' style='color: #F8F7F7;background: #3C98EC;display: inline-block;padding: 5px 10px;border-radius: 0px 25px 25px 0px;' data-grpcode=" & drM("HD_GID").ToString().Trim & ">")
@@ -330,9 +331,13 @@ Partial Public Class RadiologyAjaxRequest
                     builder.AppendLine("<td>" & GenFx.GetGender(dr("PTC_SEX")) & "</td>")
                     If Not IsDBNull(dr("DOC_NAME")) Then
                         builder.AppendLine("<td>Dr." & StrConv(dr("DOC_NAME"), vbProperCase) & "</td>")
+                    Else
+                        builder.AppendLine("<td></td>")
                     End If
                     If Not IsDBNull(dr("DSC_DESC")) Then
                         builder.AppendLine("<td>" & StrConv(dr("DSC_DESC"), vbProperCase) & "</td>")
+                    Else
+                        builder.AppendLine("<td></td>")
                     End If
                     If Not IsDBNull(dr("DVC_STATUS")) Then
                         Select Case dr("DVC_STATUS")
@@ -364,6 +369,8 @@ Partial Public Class RadiologyAjaxRequest
                         ElseIf dr("DVC_CONFIRM") = "Y" Then
                             builder.AppendLine("<td ><img src='../Img/ConfirmGreen.png' style='float:left;z-index: 150;' data-Status='Y' data-VSlno='" & dr("DV_SLNO") & "' class='Confirm' title='Dialysis Confirmed'></td>")
                         End If
+                    Else
+                        builder.AppendLine("<td></td>")
                     End If
                     If Not PatientBll.CheckDiseasesStatus(dr("PT_NO"), "DL") Then
                         Status += ("<Span class='FirstHD' title='First HD'>F</span>")
@@ -440,9 +447,13 @@ Partial Public Class RadiologyAjaxRequest
                     builder.AppendLine("<td>" & GenFx.GetGender(dr("PTC_SEX")) & "</td>")
                     If Not IsDBNull(dr("DOC_NAME")) Then
                         builder.AppendLine("<td>Dr." & StrConv(dr("DOC_NAME"), vbProperCase) & "</td>")
+                    Else
+                        builder.AppendLine("<td></td>")
                     End If
                     If Not IsDBNull(dr("DSC_DESC")) Then
                         builder.AppendLine("<td>" & StrConv(dr("DSC_DESC"), vbProperCase) & "</td>")
+                    Else
+                        builder.AppendLine("<td></td>")
                     End If
                     If Not IsDBNull(dr("DVC_STATUS")) Then
                         Select Case dr("DVC_STATUS")
@@ -467,6 +478,8 @@ Partial Public Class RadiologyAjaxRequest
                         Else
                             builder.AppendLine("<td></td>")
                         End If
+                    Else
+                        builder.AppendLine("<td></td>")
                     End If
 
                     If Not IsDBNull(dr("IP_NO")) Then
@@ -601,8 +614,9 @@ Partial Public Class RadiologyAjaxRequest
             End If
             Response.Write(builder.ToString)
         Catch ex As Exception
+            GenFx.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message() & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
         Finally
-            dt.Dispose()
+            If Not dt Is Nothing Then dt.Dispose()
         End Try
     End Sub
     Private Function SetBillCounterAndOutLet(ByVal BillCounterCode As String) As String
