@@ -267,7 +267,7 @@ Partial Public Class RadiologyAjaxRequest
         Dim Flag As String = "Y"
         Dim addVarible As String = ""
         Dim slno As Integer = 0
-        Dim Bll2 As New SettingsBLL
+        Dim SettingsBll As New SettingsBLL
         Dim HosDto As New HospitalSettingsDto
         Dim RefBll As New ReferenceBLL
         Dim InvBll As New InvestigationBLL
@@ -287,7 +287,7 @@ Partial Public Class RadiologyAjaxRequest
                     frmDate = RegDate
                 End If
             End If
-            HosDto = Bll2.GetHospitalSettings()
+            HosDto = SettingsBll.GetHospitalSettings()
             builder.AppendLine("<input id='hiddate' runat='server' value=" & RegDate & " type='hidden'/>")
             builder.AppendLine("<div id='DivDashBoardOP' class='LGShadow'>")
             builder.AppendLine("   <h1>Today's dialysis patients </h1>")
