@@ -263,7 +263,7 @@ Partial Public Class RadiologyAjaxRequest
         Dim dt As New DataTable
         Dim builder As New StringBuilder
         Dim RegDate As Date
-        Dim frmDate As Date
+        Dim UptoDate As Date
         Dim Flag As String = "Y"
         Dim addVarible As String = ""
         Dim slno As Integer = 0
@@ -281,17 +281,17 @@ Partial Public Class RadiologyAjaxRequest
                 End If
             End If
             If ToDate = "" Then
-                frmDate = RegDate
+                UptoDate = RegDate
             Else
-                If GenFx.ConvertToDate(ToDate, frmDate, "dd/MM/yyyy") = False Then
-                    frmDate = RegDate
+                If GenFx.ConvertToDate(ToDate, UptoDate, "dd/MM/yyyy") = False Then
+                    UptoDate = RegDate
                 End If
             End If
             HosDto = SettingsBll.GetHospitalSettings()
             builder.AppendLine("<input id='hiddate' runat='server' value=" & RegDate & " type='hidden'/>")
             builder.AppendLine("<div id='DivDashBoardOP' class='LGShadow'>")
             builder.AppendLine("   <h1>Today's dialysis patients </h1>")
-            dt = DialysisBll.GetDialysisPatients(DoCode, RegDate, frmDate)
+            dt = DialysisBll.GetDialysisPatients(DoCode, RegDate, UptoDate)
             builder.AppendLine("<div id='DialysisRequestView' style='left:50%;' data-visitdate='" & FromDate & "'>Dialysis Requests</div>")
             builder.AppendLine("   	<div id='DivOutPatListPending'>")
             builder.AppendLine("    <table width='100%' border='0' cellspacing='0' cellpadding='4' class='CommonTable' id='tblOpWaiting'>")
